@@ -1,6 +1,6 @@
 Imports System.Data.OleDb
 Imports System.Security
-Module modFunctions
+Public Module modFunctions
     Public _notify As New Notifications
     Public MappedDrives As New Collection
     Public Sub LogEvent(ByVal msg As String, ByVal EventType As System.Diagnostics.EventLogEntryType, ByVal LogAsMail As Boolean, ByVal Parent As Server)

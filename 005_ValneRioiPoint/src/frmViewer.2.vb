@@ -249,7 +249,7 @@ Partial Public Class frmViewer
 #End Region
 
 #Region "Timers"
-    Private Sub _tmrMonitorEnergy_Elapsed(sender As Object, e As ElapsedEventArgs)
+    Private Sub _tmrMonitorEnergy_Elapsed(sender As Object, e As ElapsedEventArgs) Handles _tmrMonitorEnergy.Elapsed
         Static exclusive As Boolean
         Try
             ' Overlapping ticks are dropped. The check is skipped while any layer is missing.
@@ -268,7 +268,7 @@ Partial Public Class frmViewer
             exclusive = False
         End Try
     End Sub
-    Private Sub _tmrMoveMouse_Elapsed(sender As Object, e As ElapsedEventArgs)
+    Private Sub _tmrMoveMouse_Elapsed(sender As Object, e As ElapsedEventArgs) Handles _tmrMoveMouse.Elapsed
         Static exclusive As Boolean
         Try
             If exclusive = True Then Exit Sub
@@ -281,7 +281,7 @@ Partial Public Class frmViewer
     End Sub
 
     ' Screen thumbnails
-    Private Sub _tmrScreenCapture_Elapsed(sender As Object, e As ElapsedEventArgs)
+    Private Sub _tmrScreenCapture_Elapsed(sender As Object, e As ElapsedEventArgs) Handles _tmrScreenCapture.Elapsed
         ' Stopped means a capture was handed to the server. The timer is then restarted only when
         ' ScreenCaptureDone is called after that capture. In every other case it is restarted at
         ' once in Finally.
@@ -312,7 +312,7 @@ Partial Public Class frmViewer
         End Try
     End Sub
 
-    Private Sub _tmrWatchDog_Elapsed(sender As Object, e As ElapsedEventArgs)
+    Private Sub _tmrWatchDog_Elapsed(sender As Object, e As ElapsedEventArgs) Handles _tmrWatchDog.Elapsed
         Dim run As Boolean = _PowerPointSlideShowRunning
         Dim Stopped As Boolean = False
         ' The watchdog acts only while a slideshow runs. If none is running, the timer is not
@@ -385,7 +385,7 @@ Partial Public Class frmViewer
         End If
     End Sub
 
-    Private Sub _tmrScreenSaver_Elapsed(sender As Object, e As ElapsedEventArgs)
+    Private Sub _tmrScreenSaver_Elapsed(sender As Object, e As ElapsedEventArgs) Handles _tmrScreenSaver.Elapsed
         ' Busy drops a tick that arrives while the previous one is still running. The check runs
         ' only while Running is set.
         Static Busy As Boolean
@@ -479,7 +479,7 @@ Partial Public Class frmViewer
     End Function
 
 #Region "Powerpoint Slideshow"
-    Private Sub myPowerPoint_SlideShowEnd(ByVal Pres As Presentation)
+    Private Sub myPowerPoint_SlideShowEnd(ByVal Pres As Presentation) Handles myPowerPoint.SlideShowEnd
         myLogging.LogDebug(">>>> PowerPoint Slideshow ended " & Pres.FullName)
         ' The flag is cleared first, so the watchdog stops acting on the show that just ended.
         _PowerPointSlideShowRunning = False

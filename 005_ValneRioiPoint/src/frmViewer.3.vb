@@ -10,9 +10,9 @@ Partial Public Class frmViewer
     ''' <summary>
     ''' Both arrays are indexed by the AssignmentType value of each layer.
     ''' </summary>
-    Public CurrentPlaylistItems() As Collection
+    Public CurrentPlaylistItems(Server.AssignmentType.SmartFolder) As Collection
 
-    Private NextPlaylistItem() As clsLocalDatabase.PlaylistItemDetail
+    Private NextPlaylistItem(Server.AssignmentType.SmartFolder) As clsLocalDatabase.PlaylistItemDetail
 
     Private _tTickerThread As Thread
     ''' <summary>
@@ -23,11 +23,11 @@ Partial Public Class frmViewer
 
     Public PowerPointManualOperation As Boolean
 
-    Public Property CurrentPlaylist As clsLocalDatabase.Schedule()
+    Public Property CurrentPlaylist As clsLocalDatabase.Schedule() = New clsLocalDatabase.Schedule(Server.AssignmentType.SmartFolder) {}
 
 #End Region
 
-    Private Sub myPowerPoint_SlideShowNextSlide(ByVal Wn As Microsoft.Office.Interop.PowerPoint.SlideShowWindow)
+    Private Sub myPowerPoint_SlideShowNextSlide(ByVal Wn As Microsoft.Office.Interop.PowerPoint.SlideShowWindow) Handles myPowerPoint.SlideShowNextSlide
         Try
             myLogging.LogDebug("PowerPoint Slideshow next slide " & Wn.View.CurrentShowPosition)
             If myViewer IsNot Nothing Then

@@ -596,7 +596,7 @@ Partial Public Class frmViewer
                     ' A missing television playlist counts as a pause of 0. The ticker playlist is
                     ' read without a null check, so a missing ticker playlist throws here.
                     PauseTime = If(TelevisionLayer.Playlist Is Nothing, 0, TelevisionLayer.Playlist.Pause)
-                    If PauseTime < TickerLayer.Playlist.Pause Then PauseTime = TickerLayer.Playlist.Pause
+                    If TickerLayer.Playlist IsNot Nothing AndAlso PauseTime < TickerLayer.Playlist.Pause Then PauseTime = TickerLayer.Playlist.Pause
 
                     If AdvancedLogging() Then myLogging.LogDebug("StartPowerPointSlideShow 12")
                     Exit For

@@ -12,8 +12,6 @@ Partial Public Class frmViewer
     Friend WithEvents VideoPlayer As AxWMPLib.AxWindowsMediaPlayer
     Friend WithEvents wmAudio As AxWMPLib.AxWindowsMediaPlayer
 
-    Public Property CurrentPlaylist As clsLocalDatabase.Schedule()
-    Public Property TickerText As String
 
 
     Public Sub ClosePowerPointPresentations()
@@ -424,13 +422,13 @@ Partial Public Class frmViewer
 #End Region
 
 
-    Private Sub ExitToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ExitToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ExitToolStripMenuItem.Click
         [Stop](False)
     End Sub
 
 
 #Region "Image flip events"
-    Private Sub _tmrImageSwitch_Elapsed(sender As Object, e As Timers.ElapsedEventArgs)
+    Private Sub _tmrImageSwitch_Elapsed(sender As Object, e As Timers.ElapsedEventArgs) Handles _tmrImageSwitch.Elapsed
         ' Static, so the flag keeps its value across elapses. Timers.Timer raises Elapsed on pool
         ' threads, and an elapse that arrives while another is still running exits at once.
         Static _imageSwitchBusy As Boolean = False
@@ -472,7 +470,7 @@ Partial Public Class frmViewer
 #End Region
 
 #Region "Wmvideoplayer events"
-    Private Sub wmvideo_ErrorEvent(sender As Object, e As EventArgs)
+    Private Sub wmvideo_ErrorEvent(sender As Object, e As EventArgs) Handles VideoPlayer.ErrorEvent
         Try
             ' Reading Error(0) can itself throw when the error list is empty, so that part has its
             ' own Try.
@@ -489,7 +487,7 @@ Partial Public Class frmViewer
             thread.Start()
         Catch : End Try
     End Sub
-    Private Sub wmvideo_PlayStateChange(sender As Object, e As AxWMPLib._WMPOCXEvents_PlayStateChangeEvent)
+    Private Sub wmvideo_PlayStateChange(sender As Object, e As AxWMPLib._WMPOCXEvents_PlayStateChangeEvent) Handles VideoPlayer.PlayStateChange
         Try
 
             Dim Status As String = "(none)"
@@ -646,7 +644,7 @@ Partial Public Class frmViewer
 #End Region
 
 #Region "WmAudioPlayer events"
-    Private Sub wmaudio_ErrorEvent(sender As Object, e As EventArgs)
+    Private Sub wmaudio_ErrorEvent(sender As Object, e As EventArgs) Handles wmAudio.ErrorEvent
         Try
             Dim sError As String = wmAudio.Error(0).errorDescription
             myLogging.LogEvent("Audio player reports error: " & sError, EventLogEntryType.Error)
@@ -661,7 +659,7 @@ Partial Public Class frmViewer
         End Try
     End Sub
 
-    Private Sub wmaudio_PlayStateChange(sender As Object, e As AxWMPLib._WMPOCXEvents_PlayStateChangeEvent)
+    Private Sub wmaudio_PlayStateChange(sender As Object, e As AxWMPLib._WMPOCXEvents_PlayStateChangeEvent) Handles wmAudio.PlayStateChange
         Try
 
             Dim Status As String = "(none)"

@@ -5,7 +5,6 @@ Partial Public Class frmViewer
     Inherits System.Windows.Forms.Form
 
     Private bshown As Boolean
-    Private Property _tmrStop As System.Timers.Timer
 
     Public Class NextItemThread
         Public Parent As frmViewer
@@ -229,7 +228,7 @@ Partial Public Class frmViewer
     ''' The next item is started on its own thread so the slide-show event returns at once. No
     ''' advance is started while a playlist is being stopped.
     ''' </summary>
-    Private Sub PowerPointSpecific_SlideShowEnded()
+    Private Sub PowerPointSpecific_SlideShowEnded() Handles PowerPointSpecific.SlideShowEnded
         If Not _StoppingPlaylist Then
             myLogging.LogDebug("myPowerPoint_SlideShowEnd 1")
             Dim t As New NextItemThread
@@ -242,11 +241,11 @@ Partial Public Class frmViewer
         End If
     End Sub
 
-    Private Sub PowerPointSpecific_SlideShowNextSlide(Position As Integer)
+    Private Sub PowerPointSpecific_SlideShowNextSlide(Position As Integer) Handles PowerPointSpecific.SlideShowNextSlide
 
     End Sub
 
-    Private Sub PowerPointSpecific_ErrorsOnPowerPoint()
+    Private Sub PowerPointSpecific_ErrorsOnPowerPoint() Handles PowerPointSpecific.ErrorsOnPowerPoint
         Try
             myLogging.LogDebug("Event ErrorsOnPowerPoint ")
             StopPowerPoint()
@@ -258,7 +257,7 @@ Partial Public Class frmViewer
     ''' <summary>
     ''' The form size is set again on every paint.
     ''' </summary>
-    Private Sub frmViewer_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs)
+    Private Sub frmViewer_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         SetFormSize()
     End Sub
 
@@ -300,7 +299,7 @@ Partial Public Class frmViewer
     ''' lands while the previous one is still working returns at once instead of reading the same
     ''' rows twice.
     ''' </summary>
-    Private Sub _tmrDataPointErrors_Elapsed(sender As Object, e As System.Timers.ElapsedEventArgs)
+    Private Sub _tmrDataPointErrors_Elapsed(sender As Object, e As System.Timers.ElapsedEventArgs) Handles _tmrDataPointErrors.Elapsed
         Static ActivityFlag As Boolean = False
         Try
             If ActivityFlag = True Then
@@ -362,7 +361,7 @@ Partial Public Class frmViewer
         End Try
     End Sub
 
-    Private Sub _tmrStop_Elapsed(sender As System.Object, e As System.Timers.ElapsedEventArgs)
+    Private Sub _tmrStop_Elapsed(sender As System.Object, e As System.Timers.ElapsedEventArgs) Handles _tmrStop.Elapsed
         myLogging.LogDebug("_tmrStop_Elapsed 1")
         [Stop](False)
         myLogging.LogDebug("_tmrStop_Elapsed 2")
@@ -371,7 +370,7 @@ Partial Public Class frmViewer
         myLogging.LogDebug("_tmrStop_Elapsed 3")
     End Sub
 
-    Private Sub frmViewer_Resize(sender As Object, e As System.EventArgs)
+    Private Sub frmViewer_Resize(sender As Object, e As System.EventArgs) Handles MyBase.Resize
         Try
             If myLogging IsNot Nothing Then
                 myLogging.LogDebug("Resize event viewer " & Width & " " & Height)
@@ -386,7 +385,7 @@ Partial Public Class frmViewer
         End Try
     End Sub
 
-    Private Sub frmViewer_Shown(sender As Object, e As System.EventArgs)
+    Private Sub frmViewer_Shown(sender As Object, e As System.EventArgs) Handles MyBase.Shown
         ' Each statement that fails is skipped and the next one still runs.
         On Error Resume Next
         bshown = True

@@ -5,19 +5,20 @@ Partial Public Class frmViewer
 
     Public Running As Boolean
     Public CompletelyStopped As Boolean
-    Private PlaylistItemIndex() As Double
-    Private CurrentPlaylistItem() As clsLocalDatabase.PlaylistItemDetail
+    Private PlaylistItemIndex(Server.AssignmentType.SmartFolder) As Double
+    Private CurrentPlaylistItem(Server.AssignmentType.SmartFolder) As clsLocalDatabase.PlaylistItemDetail
     Public Television As frmTV
     Public MediaServer As frmMMS
     Public _ppTicker As clsTicker
     Private _MouseLocationSet As Boolean
+    Private _MouseLocation As System.Drawing.Point
     Public VideoLayer As clsPlayerLayer
     Public AudioLayer As clsPlayerLayer
     Public MMSLayer As clsPlayerLayer
     Public TelevisionLayer As clsPlayerLayer
     Public TickerLayer As clsPlayerLayer
     Public Stopping As Boolean
-    Friend myPowerPoint As Microsoft.Office.Interop.PowerPoint.Application
+    Friend WithEvents myPowerPoint As Microsoft.Office.Interop.PowerPoint.Application
     Public stopclosedoitrunnning As Boolean
 
     Friend WithEvents ProgressBar1 As System.Windows.Forms.ProgressBar
@@ -36,7 +37,7 @@ Partial Public Class frmViewer
     Private WithEvents _tmrDataPointErrors As System.Timers.Timer
     Private WithEvents _tmrStop As System.Timers.Timer
 
-    Private Sub frmViewer_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
+    Private Sub frmViewer_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
 
         myLogging.LogDebug("FormClosed 1")
         ' Set only once the form has closed. Stop alone clears Running, not this.
@@ -44,13 +45,13 @@ Partial Public Class frmViewer
 
     End Sub
 
-    Private Sub frmViewer_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs)
+    Private Sub frmViewer_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         myLogging.LogDebug("FormClosing 1")
         ' Closing runs a full stop with ForStarting False, which also hides the window.
         Me.Stop(False)
     End Sub
 
-    Private Sub frmPlayer_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub frmPlayer_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         myLogging.LogDebug("frmplayer_load initiated")
 
