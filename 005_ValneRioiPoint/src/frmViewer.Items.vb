@@ -2,7 +2,8 @@ Imports System.Threading
 Imports Microsoft.Office.Core
 
 ''' <summary>
-''' How the items of the video and audio layers follow each other, and PowerPoint's start and stop.
+''' How the items of the video and audio layers follow each other, PowerPoint's start and stop, and
+''' the viewer's window on other threads.
 ''' </summary>
 Partial Public Class frmViewer
     Inherits System.Windows.Forms.Form
@@ -10,6 +11,18 @@ Partial Public Class frmViewer
     Public Delegate Sub StopDel()
     Public Delegate Sub BringPowerPointToFrontDel(ByVal filename As String)
     Public Delegate Sub StartPowerPointDel()
+
+    ''' <summary>
+    ''' Stop hides the viewer from timer threads too; its own thread does that, as Windows passes
+    ''' window messages to the thread that owns the window.
+    ''' </summary>
+    Protected Overrides Sub SetVisibleCore(ByVal value As Boolean)
+        If InvokeRequired Then
+            BeginInvoke(New Action(Of Boolean)(AddressOf SetVisibleCore), value)
+        Else
+            MyBase.SetVisibleCore(value)
+        End If
+    End Sub
 
     ''' <summary>
     ''' Starts the item looked up after the current one. The end of a presentation passes None or
