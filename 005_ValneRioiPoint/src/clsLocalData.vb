@@ -83,14 +83,28 @@ Public Class clsLocalData
     ''' The schedule in force now on this layer.
     ''' </summary>
     Public Function Schedule(ByVal AssignmentType As Server.AssignmentType) As clsLocalDatabase.Schedule
-        Return _schedules.Where(Function(s) s.AssignmentType = AssignmentType AndAlso s.TimeFrom <= Now AndAlso Now < s.TimeTo).OrderByDescending(Function(s) s.Priority).FirstOrDefault
+        Return Schedule(AssignmentType, Now)
     End Function
 
     ''' <summary>
-    ''' The next schedule to start on this layer.
+    ''' The schedule in force at that time on this layer: of those within their times, the one
+    ''' with the highest priority.
+    ''' </summary>
+    Private Function Schedule(ByVal AssignmentType As Server.AssignmentType, ByVal Time As DateTime) As clsLocalDatabase.Schedule
+        Return _schedules.Where(Function(s) s.AssignmentType = AssignmentType AndAlso s.TimeFrom <= Time AndAlso Time < s.TimeTo).OrderByDescending(Function(s) s.Priority).FirstOrDefault
+    End Function
+
+    ''' <summary>
+    ''' The schedule that follows the one in force on this layer: the first other one in force when
+    ''' a schedule starts or the one in force ends. It may have started already, as one of lower
+    ''' priority within its times has.
     ''' </summary>
     Public Function NextPlaylist(ByVal AssignmentType As Server.AssignmentType) As clsLocalDatabase.Schedule
-        Return _schedules.Where(Function(s) s.AssignmentType = AssignmentType AndAlso s.TimeFrom > Now).OrderBy(Function(s) s.TimeFrom).FirstOrDefault
+        Dim time As DateTime = Now
+        Dim current As clsLocalDatabase.Schedule = Schedule(AssignmentType, time)
+        Dim changes As IEnumerable(Of DateTime) = _schedules.Where(Function(s) s.AssignmentType = AssignmentType AndAlso s.TimeFrom > time).Select(Function(s) s.TimeFrom)
+        If current IsNot Nothing Then changes = changes.Concat({current.TimeTo})
+        Return changes.OrderBy(Function(t) t).Select(Function(t) Schedule(AssignmentType, t)).FirstOrDefault(Function(s) s IsNot Nothing AndAlso s IsNot current)
     End Function
 
     ''' <summary>

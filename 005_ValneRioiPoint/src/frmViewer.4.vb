@@ -593,8 +593,7 @@ Partial Public Class frmViewer
 
                     Dim PauseTime As Integer
 
-                    ' A missing television playlist counts as a pause of 0. The ticker playlist is
-                    ' read without a null check, so a missing ticker playlist throws here.
+                    ' A missing television or ticker playlist counts as a pause of 0.
                     PauseTime = If(TelevisionLayer.Playlist Is Nothing, 0, TelevisionLayer.Playlist.Pause)
                     If TickerLayer.Playlist IsNot Nothing AndAlso PauseTime < TickerLayer.Playlist.Pause Then PauseTime = TickerLayer.Playlist.Pause
 

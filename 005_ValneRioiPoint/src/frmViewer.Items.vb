@@ -25,6 +25,40 @@ Partial Public Class frmViewer
     End Sub
 
     ''' <summary>
+    ''' Windows paints no part of the viewer that a visible child covers, such as the video over the
+    ''' whole window; X exposes it all the same.
+    ''' </summary>
+    Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+        If Controls.Cast(Of Control).Any(Function(c) c.Visible AndAlso c.Bounds.Contains(e.ClipRectangle)) Then Exit Sub
+        MyBase.OnPaint(e)
+    End Sub
+
+    ''' <summary>
+    ''' On Windows the viewer stays below the topmost windows (the ticker, TV and stream) when it is
+    ''' brought to the front or activated. X, and a window manager for a focused borderless window
+    ''' the size of the screen, put it above them, so they are raised in its place or after it.
+    ''' </summary>
+    Public Shadows Sub BringToFront()
+        If Not RaiseTopMostForms() Then MyBase.BringToFront()
+    End Sub
+
+    Protected Overrides Sub OnActivated(ByVal e As EventArgs)
+        MyBase.OnActivated(e)
+        RaiseTopMostForms()
+    End Sub
+
+    ''' <summary>
+    ''' False when no topmost window shows.
+    ''' </summary>
+    Private Function RaiseTopMostForms() As Boolean
+        Dim forms As List(Of Form) = Application.OpenForms.Cast(Of Form).Where(Function(f) f IsNot Me AndAlso f.TopMost AndAlso f.Visible AndAlso f.IsHandleCreated).ToList
+        For Each form As Form In forms
+            form.BeginInvoke(New MethodInvoker(AddressOf form.BringToFront))
+        Next
+        Return forms.Count > 0
+    End Function
+
+    ''' <summary>
     ''' Starts the item looked up after the current one. The end of a presentation passes None or
     ''' Playlist, which stand for the video layer.
     ''' </summary>
@@ -80,6 +114,8 @@ Partial Public Class frmViewer
             Exit Sub
         End If
         ClosePowerPointPresentations()
+        ' The image's timer advances the layer only while that image shows.
+        _tmrImageSwitch.Stop()
         Select Case item.PlayerType
             Case clsLocalDatabase.PlaylistItemDetail.ePlayerType.Image
                 VideoStop()

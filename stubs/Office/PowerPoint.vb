@@ -308,20 +308,41 @@ Namespace Microsoft.Office.Interop.PowerPoint
         End Sub
 
         ''' <summary>
-        ''' The show's window runs on a thread of its own; the first slide follows at once.
+        ''' PowerPoint's window thread: every show's window runs on it, as in PowerPoint's own
+        ''' process.
+        ''' </summary>
+        Private Shared _windowThread As Control
+
+        Private Shared Function WindowThread() As Control
+            SyncLock GetType(SlideShowWindow)
+                If _windowThread Is Nothing Then
+                    Dim ready As New ManualResetEvent(False)
+                    Dim ui As New Thread(Sub()
+                                             _windowThread = New Control
+                                             Dim handle As IntPtr = _windowThread.Handle
+                                             ready.Set()
+                                             System.Windows.Forms.Application.Run()
+                                         End Sub) With {.IsBackground = True}
+                    ui.Start()
+                    ready.WaitOne()
+                End If
+                Return _windowThread
+            End SyncLock
+        End Function
+
+        ''' <summary>
+        ''' The show's window is an ordinary window, shown on PowerPoint's window thread; the first
+        ''' slide follows at once.
         ''' </summary>
         Friend Sub Start()
-            Dim ready As New ManualResetEvent(False)
-            Dim ui As New Thread(Sub()
-                                     _form = New Form With {.FormBorderStyle = FormBorderStyle.None, .StartPosition = FormStartPosition.Manual, .Bounds = Screen.PrimaryScreen.Bounds, .BackColor = Drawing.Color.Black, .TopMost = True, .Text = Path.GetFileName(Presentation.FullName)}
-                                     _form.Controls.Add(New Label With {.Dock = DockStyle.Fill, .ForeColor = Drawing.Color.White, .Font = New Drawing.Font(Drawing.FontFamily.GenericSansSerif, 28), .TextAlign = Drawing.ContentAlignment.MiddleCenter})
-                                     AddHandler _form.Shown, Sub() ready.Set()
-                                     System.Windows.Forms.Application.Run(_form)
-                                 End Sub) With {.IsBackground = True}
-            ui.Start()
-            ready.WaitOne(5000)
+            WindowThread.Invoke(New MethodInvoker(Sub()
+                                                      _form = New Form With {.FormBorderStyle = FormBorderStyle.None, .StartPosition = FormStartPosition.Manual, .Bounds = Screen.PrimaryScreen.Bounds, .BackColor = Drawing.Color.Black, .Text = Path.GetFileName(Presentation.FullName)}
+                                                      _form.Controls.Add(New Label With {.Dock = DockStyle.Fill, .ForeColor = Drawing.Color.White, .Font = New Drawing.Font(Drawing.FontFamily.GenericSansSerif, 28), .TextAlign = Drawing.ContentAlignment.MiddleCenter})
+                                                      _form.Show()
+                                                  End Sub))
             View.Started = Now
-            _timer = New Threading.Timer(AddressOf ShowNext, Nothing, 0, Timeout.Infinite)
+            _timer = New Threading.Timer(AddressOf ShowNext)
+            _timer.Change(0, Timeout.Infinite)
         End Sub
 
         Private Sub ShowNext(ByVal state As Object)
@@ -351,7 +372,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
                 View.State = PpSlideShowState.ppSlideShowDone
             End SyncLock
             Presentation.Application.SlideShowWindows.Remove(Me)
-            OnForm(AddressOf _form.Close)
+            OnForm(AddressOf _form.Dispose)
             If RaiseEnd Then Presentation.Application.OnSlideShowEnd(Presentation)
         End Sub
 
@@ -360,7 +381,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
         End Sub
 
         Public Sub Activate()
-            OnForm(AddressOf _form.Activate)
+            If _form IsNot Nothing AndAlso _form.IsHandleCreated Then _form.Invoke(New MethodInvoker(AddressOf _form.Activate))
         End Sub
 
         Public Property Left() As Single

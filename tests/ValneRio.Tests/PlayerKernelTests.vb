@@ -53,6 +53,7 @@ Public Class PlayerKernelTests
 
             k.StartServer()
             Assert.True(Kernel.WaitFor(Function() Not viewer.lblCompanyName.Visible AndAlso Not viewer.ProgressBar1.Visible, 20), "connected")
+            Assert.True(k.WaitForLog("New layers from formuistartup"), "started")
             Assert.True(k.WaitForLog("_tmrPlaylists_Elapsed 1"), "the schedulers tick")
             Assert.Contains("Connect ", k.ServerOutput)
 
@@ -107,13 +108,81 @@ Public Class PlayerKernelTests
     <Fact>
     Public Sub SinglePresentationLoopsUntilItsFileChanges()
         Dim deck As String = MediaFile("deck.pptx")
-        Using k As New Kernel("", "<player DisplayMonitor=""3"" />" & Playlist(1, "", deck) & Schedule("Video", "Deck", 1, Now.AddHours(-1), Now.AddHours(1)))
-            Assert.True(Kernel.WaitFor(Function() Count(k.Log, "PowerPoint Slideshow next slide 1") >= 2, 40), "loops")
+        Dim start As Date = InSeconds(0)
+        ' The presentation replaces an image playlist whose image is still showing.
+        Dim data As String = "<player DisplayMonitor=""3"" />" & Playlist(1, "", deck) & Playlist(2, "", MediaFile("rotated.jpg")) &
+            Schedule("Video", "Pictures", 2, start.AddHours(-1), start.AddSeconds(12)) & Schedule("Video", "Deck", 1, start.AddSeconds(12), start.AddHours(1))
+        Using k As New Kernel("", data)
+            Assert.True(k.WaitForLog("[Video] Playlist Deck started"))
+            Thread.Sleep(11000)
+            Assert.True(Count(k.Log, "PowerPoint Slideshow next slide 1") >= 2, "loops")
             Assert.True(myPowerPointSingleSlideShowMode)
             Assert.DoesNotContain("Slideshow ended", k.Log)
 
             File.SetLastWriteTime(deck, Now.AddMinutes(1))
             Assert.True(Kernel.WaitFor(Function() Count(k.Log, "[Video] Playlist Deck started") = 2, 20), "restarted after the change")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StatusNamesTheScheduleThatFollows()
+        Dim start As Date = InSeconds(0)
+        Dim video As String = MediaFile("clip.mp4")
+        Dim data As String = "<player DisplayMonitor=""3"" />" & Playlist(1, "", video) & Playlist(2, "", MediaFile("rotated.jpg")) &
+            Schedule("Video", "Morning", 1, start.AddHours(-1), start.AddSeconds(15), "Priority=""2""") &
+            Schedule("Video", "Fallback", 2, start.AddHours(-1), start.AddHours(1), "Priority=""1""")
+        Using k As New Kernel("", data)
+            Assert.True(Kernel.WaitFor(Function() k.ServerOutput.Contains("playlist Morning, playing " & video & ", next Fallback at " & start.AddHours(-1).ToString("s")), 30), k.ServerOutput)
+            Assert.True(k.WaitForLog("[Video] Playlist Fallback started"), "Fallback plays after Morning")
+            Assert.True(Now >= start.AddSeconds(15))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The colour a person sees at that point of the screen.
+    ''' </summary>
+    Private Shared Function Seen(ByVal point As Point) As Color
+        Using shot As New Bitmap(1, 1)
+            Using g As Graphics = Graphics.FromImage(shot)
+                g.CopyFromScreen(point, Point.Empty, New Size(1, 1))
+            End Using
+            Return shot.GetPixel(0, 0)
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' The ticker's form once it shows.
+    ''' </summary>
+    Private Shared Function ShownTicker() As frmTicker
+        Dim ticker As frmTicker = Nothing
+        Assert.True(Kernel.WaitFor(Function()
+                                       ticker = Application.OpenForms.OfType(Of frmTicker).FirstOrDefault(Function(f) f.Visible)
+                                       Return ticker IsNot Nothing
+                                   End Function, 30), "ticker shown")
+        Return ticker
+    End Function
+
+    <Fact>
+    Public Sub VideoTickerAndSlideShowsAreSeen()
+        Dim data As String = "<player DisplayMonitor=""3"" />" & Playlist(1, "", MediaFile("clip.mp4"), MediaFile("rotated.jpg"), MediaFile("deck.pptx")) &
+            Schedule("Video", "Show", 1, Now.AddHours(-1), Now.AddHours(1)) &
+            Schedule("Ticker", "News", 2, Now.AddHours(-1), Now.AddHours(1), "TickerText=""Seen"" TickerBackColor=""Yellow""")
+        Using k As New Kernel("", data)
+            Dim viewer As frmViewer = myViewer
+            Dim ticker As frmTicker = ShownTicker()
+            Dim bar As New Point(ticker.Left + 1, ticker.Top + 1)
+            Assert.True(k.WaitForLog("VideoLoad: "))
+            Thread.Sleep(1000)
+            Assert.True(viewer.VideoPlayer.Visible, "the video shows")
+            Assert.Equal(Color.Yellow.ToArgb, Seen(bar).ToArgb)
+
+            Assert.True(Kernel.WaitFor(Function() viewer.PictureBox1.Visible AndAlso viewer.PictureBox1.Image IsNot Nothing, 10), "the image follows")
+            Thread.Sleep(500)
+            Assert.Equal(Color.Yellow.ToArgb, Seen(bar).ToArgb)
+            Assert.True(k.WaitForLog("PowerPoint Slideshow next slide 2"))
+            Assert.Equal(Color.Yellow.ToArgb, Seen(bar).ToArgb)
+            Assert.True(k.WaitForLog("PowerPoint Slideshow ended"))
+            Assert.True(Kernel.WaitFor(Function() Not Application.OpenForms.Cast(Of Form).Any(Function(f) f.Text = "deck.pptx"), 5), "the ended show's window is gone")
         End Using
     End Sub
 
@@ -150,11 +219,7 @@ Public Class PlayerKernelTests
         Dim until As Date = InSeconds(25)
         Using k As New Kernel("", LayerSchedules(7, "mms://example.test/live", until))
             Dim viewer As frmViewer = myViewer
-            Dim ticker As frmTicker = Nothing
-            Assert.True(Kernel.WaitFor(Function()
-                                           ticker = Application.OpenForms.OfType(Of frmTicker).FirstOrDefault(Function(f) f.Visible)
-                                           Return ticker IsNot Nothing
-                                       End Function, 30), "ticker shown")
+            Dim ticker As frmTicker = ShownTicker()
             Assert.Equal("Hello ticker", viewer.TickerText)
             Assert.Equal(viewer.Bottom, ticker.Bottom)
             Assert.Equal(viewer.Width, ticker.Width)
