@@ -35,15 +35,18 @@ Partial Public Class frmViewer
 
     ''' <summary>
     ''' On Windows the viewer stays below the topmost windows (the ticker, TV and stream) when it is
-    ''' brought to the front or activated. X, and a window manager for a focused borderless window
-    ''' the size of the screen, put it above them, so they are raised in its place or after it.
+    ''' brought to the front or activated. Under X it goes above them (a window manager puts a
+    ''' focused borderless window the size of the screen above all), so they are raised in its place
+    ''' or after it. A viewer that has the focus already, as when a person clicked it, keeps it.
     ''' </summary>
     Public Shadows Sub BringToFront()
+        If ActiveForm Is Me Then Exit Sub
         If Not RaiseTopMostForms() Then MyBase.BringToFront()
     End Sub
 
-    Protected Overrides Sub OnActivated(ByVal e As EventArgs)
-        MyBase.OnActivated(e)
+    Public Shadows Sub Activate()
+        If ActiveForm Is Me Then Exit Sub
+        MyBase.Activate()
         RaiseTopMostForms()
     End Sub
 

@@ -270,7 +270,7 @@ Public Class PlayerKernelTests
         Using k As New Kernel("<ScreenSaverActive>1</ScreenSaverActive>", "<player DisplayMonitor=""0"" />")
             Dim viewer As frmViewer = myViewer
             Assert.True(k.WaitForLog("ScreenSaverMode=True"))
-            Thread.Sleep(1000)
+            Assert.True(k.WaitForLog("New layers from formuistartup"), "started")
             Assert.True(viewer.Visible)
             Cursor.Position = New Point(Cursor.Position.X - 50, Cursor.Position.Y - 50)
             Assert.True(Kernel.WaitFor(Function() Not viewer.Visible, 10), "stopped")
