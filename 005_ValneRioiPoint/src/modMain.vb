@@ -25,6 +25,10 @@ Module modMain
 
         myViewer = New frmViewer
         myViewer.Show()
+        ' Stop(False) (the context menu's Exit, the end of screen-saver mode) stops the viewer for
+        ' good and hides it; once that stop is done the kernel ends, as when the viewer is closed.
+        Dim stopped As New System.Windows.Forms.Timer With {.Interval = 1000, .Enabled = True}
+        AddHandler stopped.Tick, Sub() If Not myViewer.Visible AndAlso Not myViewer.Running AndAlso Not myViewer.CompletelyStopped Then myViewer.Close()
         ' Start waits for the server; it runs once the viewer has been shown and sized.
         myViewer.BeginInvoke(New MethodInvoker(AddressOf myViewer.Start))
     End Sub

@@ -96,6 +96,13 @@ Public Class Kernel
         modVars.myViewer.Invoke(action)
     End Sub
 
+    ''' <summary>
+    ''' Whether the kernel's message loop, as Sub Main runs it, ends within the seconds given.
+    ''' </summary>
+    Public Function Ended(ByVal seconds As Integer) As Boolean
+        Return _ui.Join(seconds * 1000)
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
             If modVars.myViewer IsNot Nothing AndAlso Not modVars.myViewer.IsDisposed Then OnViewer(AddressOf modVars.myViewer.Close)

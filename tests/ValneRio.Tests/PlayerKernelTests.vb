@@ -62,8 +62,7 @@ Public Class PlayerKernelTests
             Assert.False(viewer.Running)
             Assert.Null(viewer.VideoLayer)
             Assert.Null(viewer.TickerLayer)
-
-            k.OnViewer(AddressOf viewer.Close)
+            Assert.True(k.Ended(10), "the kernel ends")
             Assert.True(viewer.CompletelyStopped)
         End Using
     End Sub
@@ -276,6 +275,7 @@ Public Class PlayerKernelTests
             Assert.True(Kernel.WaitFor(Function() Not viewer.Visible, 10), "stopped")
             Assert.Contains("Screen saver ended by mouse movement", k.Log)
             Assert.Equal("0", modConfigFile.GetConfigFileSetting(k.ConfigFile, "ScreenSaverActive"))
+            Assert.True(k.Ended(10), "the kernel ends")
         End Using
     End Sub
 
