@@ -114,7 +114,7 @@ Module Main
                 Throw New Exception("Could not locate and start file " & sPlayerPath & ".")
             End If
         Catch ex As Exception
-
+            WriteToEventLog("Error while starting player kernel: " & ex.Message, ccProgramName, EventLogEntryType.Error, ccEventLogName)
         End Try
 
     End Sub
