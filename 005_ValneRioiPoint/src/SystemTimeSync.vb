@@ -33,8 +33,9 @@ Public Module SystemTimeSync
       sSystemTime.wSecond = CUShort(value.Second)
       sSystemTime.wMilliseconds = CUShort(value.Millisecond)
 
-      ' SetSystemTime reads these fields as UTC, not local time.
-      SetSystemTime(sSystemTime)
+      ' SetSystemTime reads these fields as UTC, not local time. It returns 0 when the clock was
+      ' not set, for example without the right to set it.
+      If SetSystemTime(sSystemTime) = 0 Then Throw New ComponentModel.Win32Exception()
       myLogging.LogDebug("New time " & value.ToString & " set")
     Catch ex As Exception
       myLogging.LogEvent("Failed to set new system time. " & ex.Message, EventLogEntryType.Error)

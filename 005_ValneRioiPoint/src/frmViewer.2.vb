@@ -27,14 +27,17 @@ Partial Public Class frmViewer
                 If (s.Bounds.Right > ScreenXmax) Then ScreenXmax = s.Bounds.Right
                 If (s.Bounds.Bottom > ScreenYmax) Then ScreenYmax = s.Bounds.Bottom
             Next
+            ' The right and bottom edges become the width and height of all monitors together.
+            ScreenXmax = ScreenXmax - ScreenXmin
+            ScreenYmax = ScreenYmax - ScreenYmin
             doonce = False
         End If
         myLogging.LogDebug("Screen settings 1 ")
         If myPlayer.Player IsNot Nothing Then
-            ' DisplayMonitor 1 or 2 picks the first or second entry of Screen.AllScreens. From
-            ' here on Xmax/Ymax hold width and height, not edges. For example, a second screen
-            ' with Left 1920 and Right 3840 gives Xmin 1920 and Xmax 1920. Any other value keeps
-            ' the combined extents gathered above.
+            ' DisplayMonitor 1 or 2 picks the first or second entry of Screen.AllScreens. Xmax/Ymax
+            ' hold width and height, not edges. For example, a second screen with Left 1920 and
+            ' Right 3840 gives Xmin 1920 and Xmax 1920. Any other value keeps the combined extents
+            ' gathered above.
             Select Case myPlayer.Player.DisplayMonitor
                 Case 1
 
@@ -198,8 +201,11 @@ Partial Public Class frmViewer
     Public Sub ImageUpdate(ByVal id As Byte, ByVal remotefilename As String, ByVal localfilename As String, ByVal animation As Server.PlaylistImageAnimation, ByVal animationspeed As Server.PlaylistImageAnimationSpeed)
         Try
             If (Not WithWPF) Then
-                ' Bitmap.FromFile keeps the file open for as long as the image is in use.
+                ' Bitmap.FromFile keeps the file open for as long as the image is in use, so the
+                ' image replaced is disposed.
+                Dim replaced As Image = PictureBox1.Image
                 PictureBox1.Image = Bitmap.FromFile(localfilename)
+                If replaced IsNot Nothing Then replaced.Dispose()
             Else
                 If Not animation = PlaylistImageAnimation.NoAnimation Then
                     Me.Refresh()

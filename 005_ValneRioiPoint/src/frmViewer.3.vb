@@ -171,7 +171,6 @@ Partial Public Class frmViewer
     ''' </summary>
     Private Sub sendCOMSignal(ByVal comport As String, ByVal message As String, ByVal wait As Double)
 
-        On Error Resume Next
         Using sp As System.IO.Ports.SerialPort = My.Computer.Ports.OpenSerialPort(comport)
             sp.BaudRate = My.Settings.SerialPortBaudRate
             Dim x() As String = (message).Split(" ")
@@ -195,17 +194,18 @@ Partial Public Class frmViewer
     ''' before any bytes are sent.
     ''' </summary>
     Private Sub sendTCPSignal(ByVal tcphost As String, ByVal tcpport As Integer, ByVal message As String, ByVal wait As Double)
-        Dim tcpc As New TcpClient(tcphost, tcpport)
-        Dim ba = System.Text.Encoding.ASCII.GetBytes(message)
-        Dim x() As String = (message).Split(" ")
-        Dim x1(0 To x.Length - 1) As Byte
-        For i As Integer = x.GetLowerBound(0) To x1.GetUpperBound(0)
-            x1(i) = CByte("&H" & x(i))
-        Next
-        Dim ns As NetworkStream = tcpc.GetStream
-        ns.Write(x1, 0, x1.Length)
-        ns.Close()
-        tcpc.Close()
+        Using tcpc As New TcpClient(tcphost, tcpport)
+            Dim ba = System.Text.Encoding.ASCII.GetBytes(message)
+            Dim x() As String = (message).Split(" ")
+            Dim x1(0 To x.Length - 1) As Byte
+            For i As Integer = x.GetLowerBound(0) To x1.GetUpperBound(0)
+                x1(i) = CByte("&H" & x(i))
+            Next
+            Dim ns As NetworkStream = tcpc.GetStream
+            ns.Write(x1, 0, x1.Length)
+            ns.Close()
+            tcpc.Close()
+        End Using
 
         If wait > 0 Then
             myLogging.LogDebug("Communication wait " & wait & " ms. ")
@@ -369,7 +369,7 @@ Partial Public Class frmViewer
                         If VideoLayer IsNot Nothing Then VideoLayer.Playlist = Nothing
                     End If
                     ' The Video scheduler is set to 1000 ms and the other layers to 3000 ms.
-                    VideoLayer.Scheduler.TimerInterval = 1000
+                    If VideoLayer IsNot Nothing Then VideoLayer.Scheduler.TimerInterval = 1000
                 Case Server.AssignmentType.Audio
                     AudioStop()
                     If ClearPlaylistInfo Then
@@ -379,7 +379,7 @@ Partial Public Class frmViewer
                         CurrentPlaylistItems(_AssignmentType) = Nothing
                         If AudioLayer IsNot Nothing Then AudioLayer.Playlist = Nothing
                     End If
-                    AudioLayer.Scheduler.TimerInterval = 3000
+                    If AudioLayer IsNot Nothing Then AudioLayer.Scheduler.TimerInterval = 3000
                 Case Server.AssignmentType.Ticker
                     If _tTickerThread IsNot Nothing Then
                         If _ppTicker IsNot Nothing Then
@@ -393,7 +393,7 @@ Partial Public Class frmViewer
                     If ClearPlaylistInfo Then
                         If TickerLayer IsNot Nothing Then TickerLayer.Playlist = Nothing
                     End If
-                    TickerLayer.Scheduler.TimerInterval = 3000
+                    If TickerLayer IsNot Nothing Then TickerLayer.Scheduler.TimerInterval = 3000
                 Case Server.AssignmentType.TV
                     If Television IsNot Nothing Then
                         Television.Stop()
@@ -401,7 +401,7 @@ Partial Public Class frmViewer
                     If ClearPlaylistInfo Then
                         If TelevisionLayer IsNot Nothing Then TelevisionLayer.Playlist = Nothing
                     End If
-                    TelevisionLayer.Scheduler.TimerInterval = 3000
+                    If TelevisionLayer IsNot Nothing Then TelevisionLayer.Scheduler.TimerInterval = 3000
                 Case Server.AssignmentType.MMS
                     If MediaServer IsNot Nothing Then
                         MediaServer.Stop()
@@ -409,7 +409,7 @@ Partial Public Class frmViewer
                     If ClearPlaylistInfo Then
                         If MMSLayer IsNot Nothing Then MMSLayer.Playlist = Nothing
                     End If
-                    MMSLayer.Scheduler.TimerInterval = 3000
+                    If MMSLayer IsNot Nothing Then MMSLayer.Scheduler.TimerInterval = 3000
             End Select
             If myPlayer IsNot Nothing Then
                 If myPlayer.Player IsNot Nothing Then

@@ -203,42 +203,48 @@ Partial Public Class frmViewer
 
     Private Sub SetiPointPPTFilename(ByVal p As Microsoft.Office.Interop.PowerPoint.Presentation, ByVal filename As String)
         Dim k As Integer
-        Try
-            If Not (p Is Nothing) Then
-                If Not (p.Tags Is Nothing) Then
-                    k = 1
-                    ' Tag names are matched exactly against IPOINT FILENAME.
-                    With p.Tags
-                        For i = 1 To .Count
-                            If .Name((i)) = "IPOINT FILENAME" Then
-                                .Delete("IPOINT FILENAME")
-                                Exit Sub
-                            End If
-                        Next
-                        ' Saved is set to True after adding the tag, so the tag change is not
-                        ' treated as an unsaved edit.
-                        .Add("IPOINT FILENAME", filename)
+        k = 1
+        Do
+            Try
+                If Not (p Is Nothing) Then
+                    If Not (p.Tags Is Nothing) Then
+                        ' Tag names are matched exactly against IPOINT FILENAME. A tag already there
+                        ' is replaced.
+                        With p.Tags
+                            For i = 1 To .Count
+                                If .Name((i)) = "IPOINT FILENAME" Then
+                                    .Delete("IPOINT FILENAME")
+                                    Exit For
+                                End If
+                            Next
+                            ' Saved is set to True after adding the tag, so the tag change is not
+                            ' treated as an unsaved edit.
+                            .Add("IPOINT FILENAME", filename)
 
-                        myLogging.LogDebug("Presentation Saved 6 ")
-                        p.Saved = True
-                    End With
+                            myLogging.LogDebug("Presentation Saved 6 ")
+                            p.Saved = True
+                        End With
+                    End If
                 End If
-            End If
+                Exit Do
+            Catch ex As Exception
+                myLogging.LogDebug("SetiPointPPTFilename Error: " & ex.Message)
 
-        Catch ex As Exception
-            myLogging.LogDebug("SetiPointPPTFilename Error: " & ex.Message)
+                ' Busy errors do not use up one of the 50 attempts; the 50th other failure is
+                ' thrown to the caller.
+                If ex.Message.Contains("(RPC_E_SERVERCALL_RETRYLATER)") Then
+                    k = k - 1
+                End If
+                myLogging.LogDebug("(warning) SetiPointPPTFilename error " & ex.Message)
+                If k = 50 Then
+                    Throw New Exception(ex.Message)
+                Else
+                    Thread.Sleep(10)
+                End If
 
-            If ex.Message.Contains("(RPC_E_SERVERCALL_RETRYLATER)") Then
-                k = k - 1
-            End If
-            myLogging.LogDebug("(warning) SetiPointPPTFilename error " & ex.Message)
-            If k = 50 Then
-                Throw New Exception(ex.Message)
-            Else
-                Thread.Sleep(10)
-            End If
-
-        End Try
+            End Try
+            k = k + 1
+        Loop Until k > 50
     End Sub
 
     ''' <summary>

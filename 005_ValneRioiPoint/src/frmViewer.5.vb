@@ -186,9 +186,10 @@ Partial Public Class frmViewer
                             For er = 1 To el
                                 sh = p.TitleMaster.Shapes(er)
                                 ' Only these shape types are passed on; ScanForSyncFilesShape
-                                ' reads their LinkFormat.
+                                ' reads their LinkFormat. A master's shape is on no slide, so
+                                ' none is passed for recreating it.
                                 If (sh.Type = MsoShapeType.msoMedia Or sh.Type = MsoShapeType.msoLinkedPicture) Then
-                                    ScanForSyncFilesShape(p.Slides(er), sh)
+                                    ScanForSyncFilesShape(Nothing, sh)
                                 End If
                             Next
                         End If
@@ -321,7 +322,7 @@ Partial Public Class frmViewer
             End If
             myLogging.LogDebug("ScanForSyncFilesShape 99 ")
         Catch ex As Exception
-            myLogging.LogEvent("Could not update link " & sh.LinkFormat.SourceFullName & ". " & ex.Message, EventLogEntryType.Error)
+            myLogging.LogEvent("Could not update link. " & ex.Message, EventLogEntryType.Error)
         End Try
     End Sub
 

@@ -36,7 +36,7 @@ Partial Public Class frmViewer
                         ' presentations are still closed in the same pass.
                         Try
                             If Not myPowerPoint Is Nothing Then
-                                myLogging.LogDebug("Presentation Saved 1 ")
+                                If Not myLogging Is Nothing Then myLogging.LogDebug("Presentation Saved 1 ")
                                 ' Marking the presentation as saved lets Close run without a save
                                 ' prompt, which would block an unattended screen.
                                 myPowerPoint.Presentations(n).Saved = MsoTriState.msoTrue
@@ -200,9 +200,13 @@ Partial Public Class frmViewer
                 End Try
 
 
-                PictureBox1.SizeMode = PictureBoxSizeMode.Zoom
+                ' An image that the rotation turned away from the screen's shape is zoomed.
+                If Not CanStretchImage(bm) Then PictureBox1.SizeMode = PictureBoxSizeMode.Zoom
 
+                ' The image replaced is disposed, which lets go of its file.
+                Dim replaced As Image = PictureBox1.Image
                 PictureBox1.Image = bm
+                If replaced IsNot Nothing Then replaced.Dispose()
 
                 PictureBox1.BringToFront()
 
@@ -572,8 +576,8 @@ Partial Public Class frmViewer
             Catch
             End Try
 
-            Dim tmpPlaylist = TelevisionLayer.Playlist
-            Dim tmpTicker = TickerLayer.Playlist
+            Dim tmpPlaylist = If(TelevisionLayer Is Nothing, Nothing, TelevisionLayer.Playlist)
+            Dim tmpTicker = If(TickerLayer Is Nothing, Nothing, TickerLayer.Playlist)
 
             Try
                 ' Element 1 of CurrentPlaylist is the one that gets reported. A missing element or

@@ -314,48 +314,50 @@ Partial Public Class frmViewer
                 sDatabaseConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sDatabase & ";"
 
                 'Starting connection
-                Dim oConnection As New OleDbConnection(sDatabaseConnectionString)
-                oConnection.Open()
+                Using oConnection As New OleDbConnection(sDatabaseConnectionString)
+                    oConnection.Open()
 
-                Dim myAdapter As OleDbDataAdapter
-                Dim myCommand As OleDbCommand
-                Dim myTable As New DataTable
-                ' creating command
-                myCommand = New OleDbCommand
-                myCommand.CommandType = CommandType.Text
-                ' At most 100 messages are handled per tick; any more wait for the following
-                ' ticks.
-                myCommand.CommandText = "select top 100 * from tblmessages"
-                myCommand.Connection = oConnection
-                myAdapter = New OleDbDataAdapter(myCommand)
-                ' Command builder
-                Dim myCommandBuilder As New OleDbCommandBuilder(myAdapter)
-                myCommandBuilder.QuotePrefix = "["
-                myCommandBuilder.QuoteSuffix = "]"
-                'load data
-                myAdapter.Fill(myTable)
-                For Each myRow As DataRow In myTable.Rows
-                    ' Only the wording differs by program group; VALNERIO and any unknown group get
-                    ' the same text.
-                    Select Case ccProgramGroupName.ToUpper
-                        Case "VALNERIO"
-                            myLogging.LogEvent("DataPoint error: " & myRow!Message & " at presentation " & myRow!Presentation, EventLogEntryType.Error)
-                        Case "ALRALIX", "DORVIVIA"
-                            myLogging.LogEvent("Presentation database error: " & myRow!Message & " at presentation " & myRow!Presentation, EventLogEntryType.Error)
-                        Case Else
-                            myLogging.LogEvent("DataPoint error: " & myRow!Message & " at presentation " & myRow!Presentation, EventLogEntryType.Error)
-                    End Select
-                    ' Delete only marks the row. The rows leave the database at Update below,
-                    ' after every message has been logged.
-                    myRow.Delete()
-                Next
-                myAdapter.Update(myTable)
+                    Dim myAdapter As OleDbDataAdapter
+                    Dim myCommand As OleDbCommand
+                    Dim myTable As New DataTable
+                    ' creating command
+                    myCommand = New OleDbCommand
+                    myCommand.CommandType = CommandType.Text
+                    ' At most 100 messages are handled per tick; any more wait for the following
+                    ' ticks.
+                    myCommand.CommandText = "select top 100 * from tblmessages"
+                    myCommand.Connection = oConnection
+                    myAdapter = New OleDbDataAdapter(myCommand)
+                    ' Command builder
+                    Dim myCommandBuilder As New OleDbCommandBuilder(myAdapter)
+                    myCommandBuilder.QuotePrefix = "["
+                    myCommandBuilder.QuoteSuffix = "]"
+                    'load data
+                    myAdapter.Fill(myTable)
+                    For Each myRow As DataRow In myTable.Rows
+                        ' Only the wording differs by program group; VALNERIO and any unknown group get
+                        ' the same text.
+                        Select Case ccProgramGroupName.ToUpper
+                            Case "VALNERIO"
+                                myLogging.LogEvent("DataPoint error: " & myRow!Message & " at presentation " & myRow!Presentation, EventLogEntryType.Error)
+                            Case "ALRALIX", "DORVIVIA"
+                                myLogging.LogEvent("Presentation database error: " & myRow!Message & " at presentation " & myRow!Presentation, EventLogEntryType.Error)
+                            Case Else
+                                myLogging.LogEvent("DataPoint error: " & myRow!Message & " at presentation " & myRow!Presentation, EventLogEntryType.Error)
+                        End Select
+                        ' Delete only marks the row. The rows leave the database at Update below,
+                        ' after every message has been logged.
+                        myRow.Delete()
+                    Next
+                    myAdapter.Update(myTable)
 
-                ' Closing connection
-                oConnection.Close()
+                    ' Closing connection
+                    oConnection.Close()
+                End Using
             End If
             ActivityFlag = False
         Catch ex As Exception
+            myLogging.LogDebug("DataPoint errors could not be read: " & ex.Message)
             ' Cleared here as well, so one failed run doesn't block every later tick.
             ActivityFlag = False
         End Try
@@ -376,8 +378,8 @@ Partial Public Class frmViewer
                 myLogging.LogDebug("Resize event viewer " & Width & " " & Height)
                 'Resize Ticker
                 If _ppTicker IsNot Nothing Then
-                    myLogging.LogEvent("Folder content changed. Restarting playlist. ", EventLogEntryType.Information)
-                    StopPlaylist(ValneRio.IPoint.Server.AssignmentType.SmartFolder, True)
+                    myLogging.LogEvent("Viewer resized. Restarting ticker. ", EventLogEntryType.Information)
+                    StopPlaylist(ValneRio.IPoint.Server.AssignmentType.Ticker, True)
                 End If
             End If
         Catch ex As Exception

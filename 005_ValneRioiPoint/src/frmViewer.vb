@@ -228,7 +228,10 @@ Partial Public Class frmViewer
                     ' Nothing for a Color is Color.Empty, which returns the form to its default
                     ' back colour behind the image.
                     Me.BackColor = Nothing
+                    ' A restart replaces the image of the start before, which is disposed.
+                    Dim replaced As Image = Me.BackgroundImage
                     Me.BackgroundImage = System.Drawing.Image.FromFile(PictureFileName)
+                    If replaced IsNot Nothing Then replaced.Dispose()
                     PictureBox1.Visible = False
                     PictureBox2.Visible = False
                 End If

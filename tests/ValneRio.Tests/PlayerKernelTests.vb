@@ -81,12 +81,15 @@ Public Class PlayerKernelTests
         Using k As New Kernel("", data)
             Dim viewer As frmViewer = myViewer
             Assert.True(Kernel.WaitFor(Function() viewer.PictureBox1.Image IsNot Nothing, 30), "the image shows")
-            Assert.True(viewer.PictureBox1.Image.Height > viewer.PictureBox1.Image.Width, "turned by its EXIF orientation")
+            Dim first As Image = viewer.PictureBox1.Image
+            Assert.True(first.Height > first.Width, "turned by its EXIF orientation")
             Assert.False(viewer.wmAudio.Visible)
 
             Dim usage As String = String.Join("|", {image, video, deck, image}.Select(Function(f) Path.GetFileName(f)))
             Assert.True(Kernel.WaitFor(Function() String.Join("|", RegularExpressions.Regex.Matches(k.ServerOutput, "Player Show \(.*/([^/]+)\)").Cast(Of RegularExpressions.Match).Select(Function(m) m.Groups(1).Value)).StartsWith(usage), 60), "video layer order: " & k.ServerOutput)
             Assert.Contains("Could not locate file " & missing, k.Log)
+            Assert.NotSame(first, viewer.PictureBox1.Image)
+            Assert.Throws(Of ArgumentException)(Function() first.Width)
             Assert.Contains(">>>> PowerPoint Slideshow ended " & Path.Combine(Path.GetTempPath, "ValneRio", "1", "deck.pptx"), k.Log)
             Assert.Contains("Playlist info " & My.Computer.Name & ": playlist Show, playing " & video, k.ServerOutput)
             Assert.Matches("Music \(.*one\.wav\)[\s\S]*Music \(.*two\.mp3\)[\s\S]*Music \(.*one\.wav\)", k.ServerOutput)
