@@ -10,9 +10,9 @@ Module Main
 
         Try
             Dim objCurrentProcess = Process.GetCurrentProcess
-            For Each clsProcess In Process.GetProcesses
-                If objCurrentProcess.Id <> clsProcess.Id Then
-                    Dim x = clsProcess.Id
+            For Each runningProcess In Process.GetProcesses
+                If objCurrentProcess.Id <> runningProcess.Id Then
+                    Dim x = runningProcess.Id
                 End If
             Next
         Catch ex As Exception

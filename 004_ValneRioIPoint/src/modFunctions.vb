@@ -62,9 +62,9 @@ Public Module modFunctions
     Public Function MappedName(ByVal FolderOrFileName As String) As String
         If FolderOrFileName.Length > 0 Then
             If FolderOrFileName.Length >= 3 AndAlso FolderOrFileName.Substring(1, 2) = ":\" Then 'is drive based
-                Dim re As String = FolderOrFileName.Substring(0, 1)
-                If MappedDrives.Contains(re) Then
-                    Return FolderOrFileName.Replace(FolderOrFileName.Substring(0, 3), MappedDrives(re) & "\")
+                Dim DriveLetter As String = FolderOrFileName.Substring(0, 1)
+                If MappedDrives.Contains(DriveLetter) Then
+                    Return FolderOrFileName.Replace(FolderOrFileName.Substring(0, 3), MappedDrives(DriveLetter) & "\")
                 End If
             End If
             Return FolderOrFileName

@@ -176,7 +176,7 @@ Partial Public Class frmViewer
         Catch ex As Exception
             myLogging.LogEvent("Could not start PowerPoint: " & ex.Message, EventLogEntryType.Error)
         Finally
-            startpowerpointdoitrunnning = False
+            StartPowerPointInProgress = False
         End Try
     End Sub
 

@@ -442,16 +442,16 @@ Partial Public Class frmViewer
             Try
                 If myPlayer.Player Is Nothing Then Exit Sub
                 If myPlayer.Player.ProgramType = ValneRio.IPoint.Player.ProgramTypes.PowerPoint Then
-                    Dim bHasOffice As Boolean
+                    Dim requiresForcedClose As Boolean
                     ' Running PowerPoint and DW20 are ended only when a DW20 process exists. The
                     ' running flag is cleared only in that case.
                     For Each p As Process In Process.GetProcesses
                         If p.ProcessName = "DW20" Then
-                            bHasOffice = True
+                            requiresForcedClose = True
                             Exit For
                         End If
                     Next
-                    If bHasOffice Then
+                    If requiresForcedClose Then
                         For Each p As Process In Process.GetProcesses
                             If p.ProcessName = "POWERPNT" Then
                                 p.Kill()

@@ -174,14 +174,14 @@ Partial Public Class frmViewer
                 ' Fix up image orientation (if necessary)
                 Try
                     ' PropertyTagOrientation (274)
-                    Dim POT As Integer = &H112 '274
+                    Dim PropertyTagOrientation As Integer = &H112 '274
                     ' Exif orientation tag 274 holds values 1 to 8. Value 1 is already upright and
                     ' needs no change. The other values are undone with the matching rotate and
                     ' flip.
-                    If Array.IndexOf(bm.PropertyIdList, POT) > -1 Then
-                        Dim PotValue As Integer = bm.GetPropertyItem(POT).Value(0)
-                        If PotValue >= 1 AndAlso PotValue <= 8 Then
-                            Select Case PotValue
+                    If Array.IndexOf(bm.PropertyIdList, PropertyTagOrientation) > -1 Then
+                        Dim orientation As Integer = bm.GetPropertyItem(PropertyTagOrientation).Value(0)
+                        If orientation >= 1 AndAlso orientation <= 8 Then
+                            Select Case orientation
                                 Case 2 : bm.RotateFlip(RotateFlipType.RotateNoneFlipX)
                                 Case 3 : bm.RotateFlip(RotateFlipType.Rotate180FlipNone)
                                 Case 4 : bm.RotateFlip(RotateFlipType.Rotate180FlipX)
@@ -192,7 +192,7 @@ Partial Public Class frmViewer
                             End Select
                             ' The tag is removed once the pixels are rotated, so no viewer applies
                             ' the rotation a second time.
-                            bm.RemovePropertyItem(POT)
+                            bm.RemovePropertyItem(PropertyTagOrientation)
                         End If
                     End If
                 Catch ex As Exception
@@ -474,7 +474,7 @@ Partial Public Class frmViewer
 #End Region
 
 #Region "Wmvideoplayer events"
-    Private Sub wmvideo_ErrorEvent(sender As Object, e As EventArgs) Handles VideoPlayer.ErrorEvent
+    Private Sub VideoPlayer_ErrorEvent(sender As Object, e As EventArgs) Handles VideoPlayer.ErrorEvent
         Try
             ' Reading Error(0) can itself throw when the error list is empty, so that part has its
             ' own Try.
@@ -491,7 +491,7 @@ Partial Public Class frmViewer
             thread.Start()
         Catch : End Try
     End Sub
-    Private Sub wmvideo_PlayStateChange(sender As Object, e As AxWMPLib._WMPOCXEvents_PlayStateChangeEvent) Handles VideoPlayer.PlayStateChange
+    Private Sub VideoPlayer_PlayStateChange(sender As Object, e As AxWMPLib._WMPOCXEvents_PlayStateChangeEvent) Handles VideoPlayer.PlayStateChange
         Try
 
             Dim Status As String = "(none)"
@@ -580,12 +580,12 @@ Partial Public Class frmViewer
             Dim tmpTicker = If(TickerLayer Is Nothing, Nothing, TickerLayer.Playlist)
 
             Try
-                ' Element 1 of CurrentPlaylist is the one that gets reported. A missing element or
-                ' a server error is swallowed, so status reporting never interrupts playback.
-                If Not Me.CurrentPlaylist(1) Is Nothing Then
+                ' The video layer's CurrentPlaylist is the one that gets reported. A missing one or a
+                ' server error is swallowed, so status reporting never interrupts playback.
+                If Not Me.CurrentPlaylist(Server.AssignmentType.Video) Is Nothing Then
                     If myServer.Connected Then
                         If Not myViewer Is Nothing Then
-                            myServer.UpdatePlaylistInfo(myServer._clientid, myPlayer.Player, CurrentPlaylist(1).Name, currentName, "", 0, nextPlaylistName, nextPlaylistFrom)
+                            myServer.UpdatePlaylistInfo(myServer._clientid, myPlayer.Player, CurrentPlaylist(Server.AssignmentType.Video).Name, currentName, "", 0, nextPlaylistName, nextPlaylistFrom)
                         End If
                     End If
                 End If
@@ -631,10 +631,10 @@ Partial Public Class frmViewer
             tmpThread.Start()
 
             Try
-                If Not Me.CurrentPlaylist(1) Is Nothing Then
+                If Not Me.CurrentPlaylist(Server.AssignmentType.Video) Is Nothing Then
                     If myServer.Connected Then
                         If Not myViewer Is Nothing Then
-                            myServer.UpdatePlaylistInfo(myServer._clientid, myPlayer.Player, CurrentPlaylist(1).Name, currentName, "", 0, nextPlaylistName, nextPlaylistFrom)
+                            myServer.UpdatePlaylistInfo(myServer._clientid, myPlayer.Player, CurrentPlaylist(Server.AssignmentType.Video).Name, currentName, "", 0, nextPlaylistName, nextPlaylistFrom)
                         End If
                     End If
                 End If
@@ -648,7 +648,7 @@ Partial Public Class frmViewer
 #End Region
 
 #Region "WmAudioPlayer events"
-    Private Sub wmaudio_ErrorEvent(sender As Object, e As EventArgs) Handles wmAudio.ErrorEvent
+    Private Sub wmAudio_ErrorEvent(sender As Object, e As EventArgs) Handles wmAudio.ErrorEvent
         Try
             Dim sError As String = wmAudio.Error(0).errorDescription
             myLogging.LogEvent("Audio player reports error: " & sError, EventLogEntryType.Error)
@@ -663,7 +663,7 @@ Partial Public Class frmViewer
         End Try
     End Sub
 
-    Private Sub wmaudio_PlayStateChange(sender As Object, e As AxWMPLib._WMPOCXEvents_PlayStateChangeEvent) Handles wmAudio.PlayStateChange
+    Private Sub wmAudio_PlayStateChange(sender As Object, e As AxWMPLib._WMPOCXEvents_PlayStateChangeEvent) Handles wmAudio.PlayStateChange
         Try
 
             Dim Status As String = "(none)"

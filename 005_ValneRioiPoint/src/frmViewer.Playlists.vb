@@ -173,12 +173,12 @@ Partial Public Class frmViewer
 
         Using sp As System.IO.Ports.SerialPort = My.Computer.Ports.OpenSerialPort(comport)
             sp.BaudRate = My.Settings.SerialPortBaudRate
-            Dim x() As String = (message).Split(" ")
-            Dim x1(0 To x.Length - 1) As Byte
-            For i As Integer = x.GetLowerBound(0) To x1.GetUpperBound(0)
-                x1(i) = CByte("&H" & x(i))
+            Dim hexValues() As String = (message).Split(" ")
+            Dim signalBytes(0 To hexValues.Length - 1) As Byte
+            For i As Integer = hexValues.GetLowerBound(0) To signalBytes.GetUpperBound(0)
+                signalBytes(i) = CByte("&H" & hexValues(i))
             Next
-            sp.Write(x1, 0, x1.Length)
+            sp.Write(signalBytes, 0, signalBytes.Length)
         End Using
 
         If wait > 0 Then
@@ -195,14 +195,13 @@ Partial Public Class frmViewer
     ''' </summary>
     Private Sub sendTCPSignal(ByVal tcphost As String, ByVal tcpport As Integer, ByVal message As String, ByVal wait As Double)
         Using tcpc As New TcpClient(tcphost, tcpport)
-            Dim ba = System.Text.Encoding.ASCII.GetBytes(message)
-            Dim x() As String = (message).Split(" ")
-            Dim x1(0 To x.Length - 1) As Byte
-            For i As Integer = x.GetLowerBound(0) To x1.GetUpperBound(0)
-                x1(i) = CByte("&H" & x(i))
+            Dim hexValues() As String = (message).Split(" ")
+            Dim signalBytes(0 To hexValues.Length - 1) As Byte
+            For i As Integer = hexValues.GetLowerBound(0) To signalBytes.GetUpperBound(0)
+                signalBytes(i) = CByte("&H" & hexValues(i))
             Next
             Dim ns As NetworkStream = tcpc.GetStream
-            ns.Write(x1, 0, x1.Length)
+            ns.Write(signalBytes, 0, signalBytes.Length)
             ns.Close()
             tcpc.Close()
         End Using

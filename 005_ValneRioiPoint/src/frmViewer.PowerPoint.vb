@@ -287,21 +287,21 @@ Partial Public Class frmViewer
                             Catch ex As Exception
                                 Try
                                     myLogging.LogEvent("Could not update link: " & ex.Message & ". Trying to recreate.", EventLogEntryType.Information)
-                                    Dim asd As Microsoft.Office.Interop.PowerPoint.Shape
+                                    Dim mediaShape As Microsoft.Office.Interop.PowerPoint.Shape
                                     ' The old shape's position and size are read before it is
                                     ' deleted, and the new media object takes them over.
-                                    asd = sl.Shapes.AddMediaObject(psFile, sh.Left, sh.Top, sh.Width, sh.Height)
+                                    mediaShape = sl.Shapes.AddMediaObject(psFile, sh.Left, sh.Top, sh.Width, sh.Height)
 
-                                    PowerPointSpecific.AddEffect(sl, asd)
+                                    PowerPointSpecific.AddEffect(sl, mediaShape)
 
                                     sh.Delete()
-                                    If (Not asd Is Nothing) Then
-                                        Marshal.ReleaseComObject(asd)
+                                    If (Not mediaShape Is Nothing) Then
+                                        Marshal.ReleaseComObject(mediaShape)
                                     End If
                                     Try
-                                        If (Not asd Is Nothing) Then
-                                            Marshal.ReleaseComObject(asd)
-                                            asd = Nothing
+                                        If (Not mediaShape Is Nothing) Then
+                                            Marshal.ReleaseComObject(mediaShape)
+                                            mediaShape = Nothing
                                             GC.Collect()
                                             GC.WaitForPendingFinalizers()
                                             GC.Collect()
@@ -368,18 +368,18 @@ Partial Public Class frmViewer
         End If
     End Sub
 
-    Public startpowerpointdoitrunnning As Boolean
+    Public StartPowerPointInProgress As Boolean
     ''' <summary>
     ''' Runs StartPowerPointDoit on a thread-pool thread and blocks the caller, polling every 100
-    ''' ms, until startpowerpointdoitrunnning becomes False. This method never clears it, so the
+    ''' ms, until StartPowerPointInProgress becomes False. This method never clears it, so the
     ''' wait lasts as long as it stays True.
     ''' </summary>
     Public Sub StartPowerPointThread()
         Dim d As StartPowerPointDel
         d = New StartPowerPointDel(AddressOf StartPowerPointDoit)
-        startpowerpointdoitrunnning = True
+        StartPowerPointInProgress = True
         d.BeginInvoke(Nothing, Nothing)
-        While (startpowerpointdoitrunnning = True)
+        While (StartPowerPointInProgress = True)
             System.Threading.Thread.Sleep(100)
         End While
     End Sub
@@ -483,10 +483,10 @@ Partial Public Class frmViewer
             myLogging.LogDebug("KillPowerPoint 2 ")
             myLogging.LogDebug("KillPowerPoint 3 ")
 
-            ' Only ProgramType 1 is handled. PowerPoint is killed only while a DW20 process is
-            ' running, and then every POWERPNT and DW20 process on the machine is killed, not only
-            ' this player's instance.
-            If (myPlayer.Player.ProgramType = 1) Then
+            ' Only the PowerPoint program type is handled. PowerPoint is killed only while a DW20
+            ' process is running, and then every POWERPNT and DW20 process on the machine is killed,
+            ' not only this player's instance.
+            If (myPlayer.Player.ProgramType = ValneRio.IPoint.Player.ProgramTypes.PowerPoint) Then
                 myLogging.LogDebug("KillPowerPoint 4 ")
                 Dim myProcess As Process
                 Dim requiresForcedClose As Boolean

@@ -42,11 +42,11 @@ Partial Public Class frmViewer
                 Case 1
 
                     myLogging.LogDebug("Screen settings A ")
-                    Dim viEcranindex As Double = 0
+                    Dim screenIndex As Double = 0
                     For Each objScreen As Screen In Screen.AllScreens
-                        viEcranindex += 1
-                        myLogging.LogDebug("Screen settings A1 " & viEcranindex)
-                        If viEcranindex = 1 Then
+                        screenIndex += 1
+                        myLogging.LogDebug("Screen settings A1 " & screenIndex)
+                        If screenIndex = 1 Then
                             ScreenXmin = objScreen.Bounds.Left
                             ScreenYmin = objScreen.Bounds.Top
                             ScreenXmax = objScreen.Bounds.Right - objScreen.Bounds.Left
@@ -59,11 +59,11 @@ Partial Public Class frmViewer
                     Next
                 Case 2
                     myLogging.LogDebug("Screen settings B ")
-                    Dim viEcranindex As Double = 0
+                    Dim screenIndex As Double = 0
                     For Each objScreen As Screen In Screen.AllScreens
-                        viEcranindex += 1
-                        myLogging.LogDebug("Screen settings B1 " & viEcranindex)
-                        If viEcranindex = 2 Then
+                        screenIndex += 1
+                        myLogging.LogDebug("Screen settings B1 " & screenIndex)
+                        If screenIndex = 2 Then
                             ScreenXmin = objScreen.Bounds.Left
                             ScreenYmin = objScreen.Bounds.Top
                             ScreenXmax = objScreen.Bounds.Right - objScreen.Bounds.Left
@@ -86,29 +86,29 @@ Partial Public Class frmViewer
         ' Each config value overrides one extent on its own. It is parsed as a Double and rounded
         ' by CInt, so "1080.6" becomes 1081. A non-numeric value raises an error, which On Error
         ' Resume Next skips, so that extent keeps its earlier value.
-        Dim svaule As String = ""
-        svaule = myLogging.GetConfigFileSetting(_configfile, "WindowTop") & ""
-        If svaule <> "" Then
-            myLogging.LogDebug("WindowTop " & svaule)
-            ScreenYmin = CInt(CDbl(svaule))
+        Dim settingValue As String = ""
+        settingValue = myLogging.GetConfigFileSetting(_configfile, "WindowTop") & ""
+        If settingValue <> "" Then
+            myLogging.LogDebug("WindowTop " & settingValue)
+            ScreenYmin = CInt(CDbl(settingValue))
         End If
 
-        svaule = myLogging.GetConfigFileSetting(_configfile, "WindowLeft") & ""
-        If svaule <> "" Then
-            myLogging.LogDebug("WindowLeft " & svaule)
-            ScreenXmin = CInt(CDbl(svaule))
+        settingValue = myLogging.GetConfigFileSetting(_configfile, "WindowLeft") & ""
+        If settingValue <> "" Then
+            myLogging.LogDebug("WindowLeft " & settingValue)
+            ScreenXmin = CInt(CDbl(settingValue))
         End If
 
-        svaule = myLogging.GetConfigFileSetting(_configfile, "WindowWidth") & ""
-        If svaule <> "" Then
-            myLogging.LogDebug("WindowWidth " & svaule)
-            ScreenXmax = CInt(CDbl(svaule))
+        settingValue = myLogging.GetConfigFileSetting(_configfile, "WindowWidth") & ""
+        If settingValue <> "" Then
+            myLogging.LogDebug("WindowWidth " & settingValue)
+            ScreenXmax = CInt(CDbl(settingValue))
         End If
 
-        svaule = myLogging.GetConfigFileSetting(_configfile, "WindowHeight") & ""
-        If svaule <> "" Then
-            myLogging.LogDebug("WindowHeight " & svaule)
-            ScreenYmax = CInt(CDbl(svaule))
+        settingValue = myLogging.GetConfigFileSetting(_configfile, "WindowHeight") & ""
+        If settingValue <> "" Then
+            myLogging.LogDebug("WindowHeight " & settingValue)
+            ScreenYmax = CInt(CDbl(settingValue))
         End If
 
 
@@ -346,7 +346,7 @@ Partial Public Class frmViewer
                         End If
 
                         Dim CurrentPlaylistItem As clsLocalDatabase.PlaylistItemDetail
-                        CurrentPlaylistItem = myViewer.CurrentPlaylistItem(1)
+                        CurrentPlaylistItem = myViewer.CurrentPlaylistItem(Server.AssignmentType.Video)
                         If (Not CurrentPlaylistItem Is Nothing) Then
                             If CurrentPlaylistItem.PlayerType = clsLocalDatabase.PlaylistItemDetail.ePlayerType.PowerPoint Then
                                 ' The presentation is brought to front through BeginInvoke, so

@@ -19,7 +19,7 @@ Partial Public Class frmViewer
     Public TickerLayer As clsPlayerLayer
     Public Stopping As Boolean
     Friend WithEvents myPowerPoint As Microsoft.Office.Interop.PowerPoint.Application
-    Public stopclosedoitrunnning As Boolean
+    Public StopInProgress As Boolean
 
     Friend WithEvents ProgressBar1 As System.Windows.Forms.ProgressBar
     Friend WithEvents lblCompanyName As System.Windows.Forms.Label
@@ -51,7 +51,7 @@ Partial Public Class frmViewer
         Me.Stop(False)
     End Sub
 
-    Private Sub frmPlayer_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmViewer_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         myLogging.LogDebug("frmplayer_load initiated")
 
@@ -326,11 +326,11 @@ Partial Public Class frmViewer
         theDelegate = New StopDel(AddressOf StopDelPowerPoint)
         ' The flag is set before BeginInvoke so the worker, running on a thread-pool thread,
         ' cannot clear it before this wait loop starts.
-        stopclosedoitrunnning = True
+        StopInProgress = True
         theDelegate.BeginInvoke(Nothing, Nothing)
         ' Waits on the flag set just above. Both StopDelPowerPoint and Stop clear it as their last
         ' step, so this call returns only after one of them has run to the end.
-        While stopclosedoitrunnning
+        While StopInProgress
             Thread.Sleep(100)
         End While
         myLogging.LogDebug("Stopping viewer cc")
@@ -458,14 +458,14 @@ Partial Public Class frmViewer
         Running = False
         If Not ForStarting And Me.Visible = True Then Me.Visible = False
         ResetCursor()
-        stopclosedoitrunnning = False
+        StopInProgress = False
 
 
     End Sub
 
     Public Sub StopDelPowerPoint()
         ' Errors are passed over so the routine always reaches the end and clears
-        ' stopclosedoitrunnning; otherwise StopFromRemote would keep waiting.
+        ' StopInProgress; otherwise StopFromRemote would keep waiting.
         On Error Resume Next
 
         Stopping = True
@@ -558,7 +558,7 @@ Partial Public Class frmViewer
         ClosePowerPointPresentations()
         StopPowerPoint()
 
-        stopclosedoitrunnning = False
+        StopInProgress = False
         myLogging.LogDebug("Stopping viewer b done")
 
     End Sub
