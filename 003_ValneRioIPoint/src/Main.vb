@@ -169,8 +169,7 @@ Module Main
             Next
 
         Catch ex As Exception
-            Dim sTemp As String = "Upgrade error: " & ex.Message
-            LogDebug(sTemp)
+            LogDebug("Upgrade error: " & ex.Message)
             Throw New Exception(ex.Message)
         End Try
 

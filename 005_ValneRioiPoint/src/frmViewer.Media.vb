@@ -288,10 +288,6 @@ Partial Public Class frmViewer
         VideoPlayer.Visible = True
         VideoPlayer.BringToFront()
 
-        If Not TelevisionLayer Is Nothing Then
-            Dim tmpPlaylist = TelevisionLayer.Playlist
-        End If
-
         ' The ticker is brought back in front because BringToFront on the video above would
         ' otherwise cover it.
         If Not TickerLayer Is Nothing Then
@@ -514,14 +510,6 @@ Partial Public Class frmViewer
 
             myLogging.LogDebug("VideoPlayer: PlayState: " & Status)
 
-            Dim tmpNextPlaylistName As String = ""
-            Dim tmpNextPlaylistFrom As DateTime
-
-            If Not VideoLayer Is Nothing AndAlso VideoLayer.NextPlaylist IsNot Nothing Then
-                tmpNextPlaylistName = VideoLayer.NextPlaylist.Name
-                tmpNextPlaylistFrom = VideoLayer.NextPlaylist.TimeFrom
-            End If
-
             ' State 3 (Playing) reports status, and state 8 (MediaEnded) advances to the next
             ' item. Both run on low-priority background threads so the ActiveX event returns
             ' quickly.
@@ -576,9 +564,6 @@ Partial Public Class frmViewer
             Catch
             End Try
 
-            Dim tmpPlaylist = If(TelevisionLayer Is Nothing, Nothing, TelevisionLayer.Playlist)
-            Dim tmpTicker = If(TickerLayer Is Nothing, Nothing, TickerLayer.Playlist)
-
             Try
                 ' The video layer's CurrentPlaylist is the one that gets reported. A missing one or a
                 ' server error is swallowed, so status reporting never interrupts playback.
@@ -606,8 +591,6 @@ Partial Public Class frmViewer
 
             For i As Integer = 1 To 50
                 Try
-                    Dim tmpPlaylist As WMPLib.IWMPPlaylist
-                    tmpPlaylist = VideoPlayer.currentPlaylist
                     currentName = _htVideoNameList(VideoPlayer.currentMedia.sourceURL)
 
                     Exit For
@@ -686,14 +669,6 @@ Partial Public Class frmViewer
 
             myLogging.LogDebug("AudioPlayer: PlayState: " & Status)
 
-            Dim tmpNextPlaylistName As String = ""
-            Dim tmpNextPlaylistFrom As DateTime
-
-            If Not AudioLayer Is Nothing AndAlso AudioLayer.NextPlaylist IsNot Nothing Then
-                tmpNextPlaylistName = AudioLayer.NextPlaylist.Name
-                tmpNextPlaylistFrom = AudioLayer.NextPlaylist.TimeFrom
-            End If
-
             ' Audio advances on state 1 (Stopped), while video advances on MediaEnded.
             Select Case e.newState
                 Case 3
@@ -751,9 +726,6 @@ Partial Public Class frmViewer
             For i As Integer = 1 To 50
 
                 Try
-                    Dim tmpPlaylist As WMPLib.IWMPPlaylist
-
-                    tmpPlaylist = wmAudio.currentPlaylist
                     currentName = _htAudioNameList(wmAudio.currentMedia.sourceURL)
 
                     Exit For

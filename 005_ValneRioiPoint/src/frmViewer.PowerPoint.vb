@@ -159,7 +159,7 @@ Partial Public Class frmViewer
         ' pw is slide width over screen width and gv works out to 1 - pw, so Width is scaled by pw
         ' and Left by 2 - pw. Example: slide 960, screen 1920 gives pw 0.5, and a shape at Left
         ' 100, Width 400 ends at Left 150, Width 200.
-        pw = CDbl(w) / CDbl(screenw)
+        pw = w / screenw
         Dim neww As Double
         neww = sh.Width * (1 - pw)
         Dim gv As Double = 0
@@ -389,7 +389,6 @@ Partial Public Class frmViewer
     ''' the DocumentRecovery subkey also exists.
     ''' </summary>
     Private Sub DeletePowerPointDisabledSettings(ByVal version As String)
-        Dim msg As String
         Try
             If My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & version & "\PowerPoint\Resiliency") Is Nothing = False Then
                 If My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & version & "\PowerPoint\Resiliency\DocumentRecovery") Is Nothing = False Then
@@ -408,13 +407,11 @@ Partial Public Class frmViewer
             End If
 
         Catch ex As Exception
-            msg = "Failed to delete document recovery settings " & ex.Message
-            myLogging.LogDebug(msg)
+            myLogging.LogDebug("Failed to delete document recovery settings " & ex.Message)
         End Try
     End Sub
 
     Private Sub DeletePowerPointDocumentRecoverySettings(ByVal version As String)
-        Dim msg As String
         Try
             If My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & version & "\PowerPoint\Resiliency") Is Nothing = False Then
                 If My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & version & "\PowerPoint\Resiliency\DocumentRecovery") Is Nothing = False Then
@@ -431,8 +428,7 @@ Partial Public Class frmViewer
             End If
 
         Catch ex As Exception
-            msg = "Failed to delete document recovery settings " & ex.Message
-            myLogging.LogDebug(msg)
+            myLogging.LogDebug("Failed to delete document recovery settings " & ex.Message)
         End Try
     End Sub
 

@@ -386,7 +386,6 @@ Partial Public Class frmViewer
             Dim sh As Double = MonitorsVertical()
 
 
-            Dim ab As Microsoft.Office.Interop.PowerPoint.Slide = Nothing
             Dim oSlideShowWindow As Microsoft.Office.Interop.PowerPoint.SlideShowWindow
 
             Dim i As Integer
@@ -407,7 +406,6 @@ Partial Public Class frmViewer
                                 .LoopUntilStopped = Microsoft.Office.Core.MsoTriState.msoTrue
                             End If
                         End With
-                        If Not ab Is Nothing Then Marshal.ReleaseComObject(ab)
                     Else
                         If AdvancedLogging() Then myLogging.LogDebug("StartPowerPointSlideShow 3 a")
 
